@@ -992,27 +992,26 @@ Partial Public Class Thermo_ScatterAVGChart
         Next
     End Sub
     ''' <summary>
-    ''' Corners of a triangle PointSize2 wide and high, centred on (x, y + yOffset) with its apex
-    ''' up; yOffset is in pixels, so 0 leaves it on the point.
+    ''' Corners of a triangle 2 × PointSize2 wide and high, as big as the average square, centred
+    ''' on (x, y + yOffset) with its apex up; yOffset is in pixels, so 0 leaves it on the point.
     ''' </summary>
     Private Function getPointArry(ByVal x As Single, ByVal y As Single, ByVal yOffset As Single) As PointF()
-        Dim half As Single = PointSize2 / 2
         y = y + yOffset
-        Return New PointF() {New PointF(x - half, y + half), New PointF(x + half, y + half), New PointF(x, y - half)}
+        Return New PointF() {New PointF(x - PointSize2, y + PointSize2), New PointF(x + PointSize2, y + PointSize2), New PointF(x, y - PointSize2)}
     End Function
 
     ''' <summary>
     ''' The same triangle just right of getPointArry's, so the three make one marker across the stem.
     ''' </summary>
     Private Function getPointArry_right(ByVal x As Single, ByVal y As Single, ByVal yOffset As Single) As PointF()
-        Return getPointArry(x + PointSize2, y, yOffset)
+        Return getPointArry(x + (PointSize2 * 2), y, yOffset)
     End Function
 
     ''' <summary>
     ''' The same triangle just left of getPointArry's.
     ''' </summary>
     Private Function getPointArry_left(ByVal x As Single, ByVal y As Single, ByVal yOffset As Single) As PointF()
-        Return getPointArry(x - PointSize2, y, yOffset)
+        Return getPointArry(x - (PointSize2 * 2), y, yOffset)
     End Function
 
     Private Sub PictureMain_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureMain.Click
