@@ -81,6 +81,7 @@ Public Class Thermo_RangeAVGChart
         oG.Clear(PicColor)
         oG.Flush()
         Invalidate()
+        Return True
     End Function
 
     '初使化圖表
@@ -121,6 +122,8 @@ Public Class Thermo_RangeAVGChart
             oSolidBrush.Color = PicColor
             oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, PictureMain.Height)
 
+            ' The top margin is set anew at each draw, so the title band is added to it once.
+            UBoundary = 20
             If ShowTitle = True Then
                 '設定表頭
                 oSolidBrush.Color = TitleBackColor

@@ -145,6 +145,7 @@ Partial Public Class Thermo_ScatterAVGChart
         MaxGluPoint.Clear()
         minGluPoint.Clear()
         Me.Invalidate()
+        Return True
     End Function
 
     ''' <summary>
@@ -349,11 +350,13 @@ Partial Public Class Thermo_ScatterAVGChart
             oSolidBrush.Color = PicColor
             oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, PictureMain.Height)
 
+            ' The margins are set anew at each draw, so the title band and the legend are added
+            ' to them once.
+            UBoundary = 20
+            DBoundary = 50
             If ShowTitle Then
                 oSolidBrush.Color = TitleBackColor
                 oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, TitleHeight)
-                ' UBoundary grows by TitleHeight on every call with ShowTitle set, and clearData
-                ' does not reset it.
                 UBoundary = UBoundary + TitleHeight
 
                 'Drawing Title
@@ -367,8 +370,6 @@ Partial Public Class Thermo_ScatterAVGChart
             End If
 
             If ShowLegend Then
-                ' DBoundary grows by 40 on every call with ShowLegend set, and clearData does not
-                ' reset it.
                 DBoundary = DBoundary + 40
                 Dim legend_height As Int16 = 28
                 oPen.Color = Drawing.Color.Black

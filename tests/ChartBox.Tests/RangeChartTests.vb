@@ -41,6 +41,18 @@ Public Class RangeChartTests
     End Sub
 
     <Fact>
+    Public Sub DrawingAgainAfterClearDataGivesTheSamePicture()
+        Dim chart = NewRange()
+        chart.ShowTitle = True
+        chart.Title = "Range"
+        Dim first As Byte() = DrawOne(chart, 300, 120, 240).saveGraph()
+        Assert.True(chart.clearData())
+        Assert.True(chart.AddPoint("A", 300, 120, 240))
+        Assert.True(chart.DrawGraph())
+        Assert.Equal(first, chart.saveGraph())
+    End Sub
+
+    <Fact>
     Public Sub HoveringABarShowsItsMaxMinAndAverage()
         Dim chart = DrawOne(NewRange(), 300, 120, 240)
         Assert.Equal("Maximum:300" & vbNewLine & "Minimum:120" & vbNewLine & "Average:240", Hover(chart, 264, 185))

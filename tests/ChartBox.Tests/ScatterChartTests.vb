@@ -4,15 +4,19 @@
 ''' </summary>
 Public Class ScatterChartTests
     ''' <summary>Readings A 10 and B 40, both averages 30 and an average line at 20.</summary>
-    Private Shared Function DrawModeOne() As Thermo_ScatterAVGChart
-        Dim chart = NewScatter()
-        Assert.True(chart.initializeGraphSheet())
+    Private Shared Sub AddModeOne(chart As Thermo_ScatterAVGChart)
         Assert.True(chart.AddPoint("A", "12/01", 10))
         Assert.True(chart.AddPoint("B", "12/02", 40))
         Assert.True(chart.AddAVGPoint(30))
         Assert.True(chart.AddAVGPoint(30))
         Assert.True(chart.Add_Avg_Line_Point1("A", "", 20))
         Assert.True(chart.Add_Avg_Line_Point1("B", "", 20))
+    End Sub
+
+    Private Shared Function DrawModeOne() As Thermo_ScatterAVGChart
+        Dim chart = NewScatter()
+        Assert.True(chart.initializeGraphSheet())
+        AddModeOne(chart)
         Assert.True(chart.DrawGraph())
         Return chart
     End Function
@@ -73,6 +77,21 @@ Public Class ScatterChartTests
         Assert.Equal(Rgb(chart.PicColor), PixelAt(chart, 151, 205))
         Assert.Null(Hover(chart, 149, 203))
         Assert.Null(Hover(chart, 150, 110))
+    End Sub
+
+    <Fact>
+    Public Sub DrawingAgainAfterClearDataGivesTheSamePicture()
+        Dim chart = NewScatter()
+        chart.ShowTitle = True
+        chart.ShowLegend = True
+        chart.initializeGraphSheet()
+        AddModeOne(chart)
+        Assert.True(chart.DrawGraph())
+        Dim first As Byte() = chart.saveGraph()
+        Assert.True(chart.clearData())
+        AddModeOne(chart)
+        Assert.True(chart.DrawGraph())
+        Assert.Equal(first, chart.saveGraph())
     End Sub
 
     <Theory>
