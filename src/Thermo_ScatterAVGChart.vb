@@ -837,12 +837,9 @@ Partial Public Class Thermo_ScatterAVGChart
 
                     If i < AVGPoint.Count - 1 Then
                         If (AVGPoint(i) > 0) AndAlso (AVGPoint(i + 1) > 0) Then
-                            ' Clamping writes back into AVGPoint itself. After one DrawGraph, any
-                            ' stored average above the axis maximum stays replaced by Yscale_Max
-                            ' in later draws and tooltips.
-                            If AVGPoint(i) > Yscale_Max Then AVGPoint(i) = Yscale_Max
-                            If AVGPoint(i + 1) > Yscale_Max Then AVGPoint(i + 1) = Yscale_Max
-                            oG.DrawLine(oPen, (curpoint) + PointSize2, YAxisPoint(AVGPoint(i)), (curpoint) + XPoint, YAxisPoint(AVGPoint(i + 1)))
+                            ' Only the line's ends are clamped to the axis maximum; AVGPoint keeps
+                            ' the values as added, for the tooltips and later draws.
+                            oG.DrawLine(oPen, (curpoint) + PointSize2, YAxisPoint(Math.Min(AVGPoint(i), Yscale_Max)), (curpoint) + XPoint, YAxisPoint(Math.Min(AVGPoint(i + 1), Yscale_Max)))
 
                         End If
 

@@ -71,6 +71,19 @@ Public Class ScatterChartTests
     End Sub
 
     <Fact>
+    Public Sub AveragesPinnedToTheTopKeepTheirOwnValuesInTheTooltips()
+        Dim chart = NewScatter()
+        chart.initializeGraphSheet()
+        chart.AddPoint("A", "12/01", 10)
+        chart.AddPoint("B", "12/02", 10)
+        chart.AddAVGPoint(135)
+        chart.AddAVGPoint(140)
+        Assert.True(chart.DrawGraph())
+        Assert.Equal("135", Hover(chart, 150, 18))
+        Assert.Equal("140", Hover(chart, 350, 18))
+    End Sub
+
+    <Fact>
     Public Sub ClearDataEmptiesThePictureAndTheTooltips()
         Dim chart = DrawModeOne()
         chart.clearData()
