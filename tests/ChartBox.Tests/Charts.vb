@@ -9,9 +9,9 @@ Imports System.Reflection
 ''' BMP of saveGraph, and the tooltip from Label1 after a mouse move over PictureMain.
 ''' </summary>
 Module Charts
-    Function NewRange(Optional width As Integer = 500) As Thermo_RangeAVGChart
+    Function NewRange() As Thermo_RangeAVGChart
         Dim chart As New Thermo_RangeAVGChart()
-        chart.Size = New Size(width, 300)
+        chart.Size = New Size(500, 300)
         Return chart
     End Function
 

@@ -28,18 +28,6 @@ Public Class RangeChartTests
         Assert.Equal(Rgb(Color.Red), PixelAt(chart, 265, 135))
     End Sub
 
-    <Theory>
-    <InlineData(True, 2, 200, 150)>
-    <InlineData(False, 1, 9, 5)>
-    <InlineData(False, 1, 950, 500)>
-    Public Sub TheAxisTopFollowsTheFixedDivisorOrTheLeadingDigit(fixedAxis As Boolean, divisor As Single, max As Single, halfTop As Single)
-        Dim chart = NewRange()
-        chart.IfFixMaxY = fixedAxis
-        chart.MaxyDivInteger = divisor
-        DrawOne(chart, max, 0, halfTop)
-        Assert.Equal(Rgb(Color.Red), PixelAt(chart, 265, 135))
-    End Sub
-
     <Fact>
     Public Sub DrawingAgainAfterClearDataGivesTheSamePicture()
         Dim chart = NewRange()

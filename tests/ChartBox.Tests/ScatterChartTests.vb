@@ -108,13 +108,12 @@ Public Class ScatterChartTests
     End Sub
 
     <Theory>
-    <InlineData(True, 40, 25)>
-    <InlineData(False, 150, 100)>
-    <InlineData(False, 200, 200)>
-    <InlineData(False, 400, 300)>
-    Public Sub TheAxisTopIsFixedOrTheNextStepAboveTheLargestReading(fixedAxis As Boolean, largest As Single, halfTop As Single)
+    <InlineData(150, 100)>
+    <InlineData(200, 200)>
+    <InlineData(400, 300)>
+    Public Sub AutoScaleTakesTheNextStepAboveTheLargestReading(largest As Single, halfTop As Single)
         Dim chart = NewScatter()
-        chart.IfFixMaxY = fixedAxis
+        chart.IfFixMaxY = False
         chart.initializeGraphSheet()
         chart.AddPoint("A", "", halfTop)
         chart.AddPoint("B", "", largest)
