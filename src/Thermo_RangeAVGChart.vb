@@ -9,6 +9,7 @@ Public Class Thermo_RangeAVGChart
 
     Private Xscale_Max As UInt16 = 3        '每節刻度間格
     Private Yscale_Max As UInt16 = 0        '每節間格刻度為
+    Private YData_Max As UInt16 = 0         'largest Max added since clearData, the auto scale's input
 
     Private XPoint As Single                '每一點的x位置
     Private YPoint As Single                '每一點的y位置
@@ -74,7 +75,7 @@ Public Class Thermo_RangeAVGChart
     Public Function clearData() As Boolean
         ' Resetting the scale and the hover map keeps old points from shaping the next draw or
         ' showing stale tooltips.
-        Yscale_Max = 0
+        YData_Max = 0
         HPoint.Clear()
         DataList.Clear()
 
@@ -177,7 +178,7 @@ Public Class Thermo_RangeAVGChart
             '標出邊界
             Xscale_Max = DataList.Count
 
-            Yscale_Max = MaxY(Yscale_Max)
+            Yscale_Max = MaxY(YData_Max)
 
             XPoint = (PictureMain.Width - (LBoundary + RBoundary)) / Xscale_Max
             YPoint = (PictureMain.Height - (UBoundary + DBoundary)) / Yscale_Max
@@ -351,10 +352,10 @@ Public Class Thermo_RangeAVGChart
 
     Public Function AddPoint(ByVal MXLabel As String, ByVal MMax As Single, ByVal MMin As Single, ByVal MAVG As Single) As Boolean
         Try
-            ' Yscale_Max tracks the largest Max added since the last clearData. It is used as the
+            ' YData_Max tracks the largest Max added since the last clearData. It is used as the
             ' input for the auto scale. It is a UInt16, so fractions round, and a Max above 65535
             ' throws. In that case AddPoint returns False without adding the point.
-            If MMax > Yscale_Max Then Yscale_Max = MMax
+            If MMax > YData_Max Then YData_Max = MMax
             Dim PD As PointData
             With PD
                 .XLabel = MXLabel

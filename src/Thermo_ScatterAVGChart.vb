@@ -23,10 +23,11 @@ Partial Public Class Thermo_ScatterAVGChart
     ''' </summary>
     Private Xscale_Max As UShort = 3
     ''' <summary>
-    ''' Running maximum of added values until DrawGraph replaces it with the axis maximum; clearData
-    ''' resets it to 0.
+    ''' The axis maximum, set by DrawGraph from YData_Max, the running maximum of added values that
+    ''' clearData resets to 0.
     ''' </summary>
     Private Yscale_Max As UShort = 0
+    Private YData_Max As UShort = 0
     Public Yscale_Min As UShort
     Private XPoint As Single
     Private YPoint As Single
@@ -131,7 +132,7 @@ Partial Public Class Thermo_ScatterAVGChart
     ''' here. Margins, colors and targets are kept.
     ''' </summary>
     Public Function clearData() As Boolean
-        Yscale_Max = 0
+        YData_Max = 0
         DrawPoint.Clear()
         Draw_Avg_Line_Point1.Clear()
         Draw_Avg_Line_Point2.Clear()
@@ -216,9 +217,9 @@ Partial Public Class Thermo_ScatterAVGChart
             Dim oPoint As New PointData
             oPoint.MDate = MDate
             oPoint.MValue = MValue
-            ' Yscale_Max is a UShort, so the value is rounded on assignment. A value above 65535
+            ' YData_Max is a UShort, so the value is rounded on assignment. A value above 65535
             ' throws here, the call returns False and the reading is not stored.
-            If Yscale_Max < MValue Then Yscale_Max = MValue
+            If YData_Max < MValue Then YData_Max = MValue
 
             If DrawPoint.ContainsKey(XData) Then
                 DrawPoint(XData).Add(oPoint)
@@ -240,7 +241,7 @@ Partial Public Class Thermo_ScatterAVGChart
             Dim oPoint As New PointData
             oPoint.MDate = MDate
             oPoint.MValue = MValue
-            If Yscale_Max < MValue Then Yscale_Max = MValue
+            If YData_Max < MValue Then YData_Max = MValue
 
             If Draw_Avg_Line_Point1.ContainsKey(XData) Then
                 Draw_Avg_Line_Point1(XData).Add(oPoint)
@@ -262,7 +263,7 @@ Partial Public Class Thermo_ScatterAVGChart
             Dim oPoint As New PointData
             oPoint.MDate = MDate
             oPoint.MValue = MValue
-            If Yscale_Max < MValue Then Yscale_Max = MValue
+            If YData_Max < MValue Then YData_Max = MValue
 
             If Draw_Avg_Line_Point2.ContainsKey(XData) Then
                 Draw_Avg_Line_Point2(XData).Add(oPoint)
@@ -284,7 +285,7 @@ Partial Public Class Thermo_ScatterAVGChart
             Dim oPoint As New PointData
             oPoint.MDate = MDate
             oPoint.MValue = MValue
-            If Yscale_Max < MValue Then Yscale_Max = MValue
+            If YData_Max < MValue Then YData_Max = MValue
 
             If Draw_Avg_Line_Point3.ContainsKey(XData) Then
                 Draw_Avg_Line_Point3(XData).Add(oPoint)
@@ -306,7 +307,7 @@ Partial Public Class Thermo_ScatterAVGChart
             Dim oPoint As New PointData
             oPoint.MDate = MDate
             oPoint.MValue = MValue
-            If Yscale_Max < MValue Then Yscale_Max = MValue
+            If YData_Max < MValue Then YData_Max = MValue
 
             If Draw_Avg_Line_Point4.ContainsKey(XData) Then
                 Draw_Avg_Line_Point4(XData).Add(oPoint)
@@ -431,9 +432,9 @@ Partial Public Class Thermo_ScatterAVGChart
 
             'Set scale
             Xscale_Max = DrawPoint.Count
-            ' The running maximum collected by the Add methods is replaced here. With IfFixMaxY,
+            ' The axis comes from the running maximum collected by the Add methods. With IfFixMaxY,
             ' the data is ignored and YAixsMax is used.
-            Yscale_Max = MaxY(Yscale_Max)
+            Yscale_Max = MaxY(YData_Max)
 
             ' A 500 × 300 picture with margins L50 R20 U20 D50 gives a 430 × 230 plot. 7 columns
             ' give XPoint of about 61.4, and an axis of 200 gives YPoint 1.15.

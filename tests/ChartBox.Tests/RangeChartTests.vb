@@ -24,7 +24,9 @@ Public Class RangeChartTests
         Dim chart = NewRange()
         chart.IfFixMaxY = False
         DrawOne(chart, 347, 100, 200)
-        ' 347 gives an axis of 400, so 200 sits halfway up the 230 px plot.
+        ' 347 gives an axis of 400, so 200 sits halfway up the 230 px plot, at each draw.
+        Assert.Equal(Rgb(Color.Red), PixelAt(chart, 265, 135))
+        Assert.True(chart.DrawGraph())
         Assert.Equal(Rgb(Color.Red), PixelAt(chart, 265, 135))
     End Sub
 

@@ -117,8 +117,10 @@ Public Class ScatterChartTests
         chart.initializeGraphSheet()
         chart.AddPoint("A", "", halfTop)
         chart.AddPoint("B", "", largest)
-        Assert.True(chart.DrawGraph())
-        Assert.Equal(Rgb(chart.PointColor), PixelAt(chart, 151, 136))
+        For Each draw In {1, 2}
+            Assert.True(chart.DrawGraph())
+            Assert.Equal(Rgb(chart.PointColor), PixelAt(chart, 151, 136))
+        Next
     End Sub
 
     <Fact>
