@@ -123,8 +123,10 @@ Public Class Thermo_RangeAVGChart
             oSolidBrush.Color = PicColor
             oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, PictureMain.Height)
 
-            ' The top margin is set anew at each draw, so the title band is added to it once.
+            ' The top margin and the hover map are set anew at each draw, so the title band is added
+            ' once and the tooltips follow the bars drawn last.
             UBoundary = 20
+            HPoint.Clear()
             If ShowTitle = True Then
                 '設定表頭
                 oSolidBrush.Color = TitleBackColor
@@ -141,6 +143,7 @@ Public Class Thermo_RangeAVGChart
                 drawTitleY = oG.MeasureString(Title, FontTitle).Height
                 drawTitleY = (TitleHeight / 2) - (drawTitleY / 2)
                 oG.DrawString(Title, FontTitle, oSolidBrush, drawTitleX, drawTitleY)
+                FontTitle.Dispose()
             End If
 
             If ShowBorder Then
@@ -159,7 +162,7 @@ Public Class Thermo_RangeAVGChart
 
             '將x單位畫下來
             DrawHere = (PictureMain.Width - (LBoundary + RBoundary)) / 2 + LBoundary
-            DrawHere = DrawHere - (oG.MeasureString(XLabel, oFont).Width / 2)
+            DrawHere = DrawHere - (oG.MeasureString(XLabel, FontUnit).Width / 2)
             oSolidBrush.Color = UnitTitleColor
 
             If ShowLegend Then
@@ -170,10 +173,12 @@ Public Class Thermo_RangeAVGChart
 
             '將y單位畫下來
             DrawHere = (PictureMain.Height - (UBoundary + DBoundary)) / 2 + UBoundary
-            DrawHere = DrawHere - (oG.MeasureString(YLabel, oFont).Width / 2)
+            DrawHere = DrawHere - (oG.MeasureString(YLabel, FontUnit).Width / 2)
             Dim myStringFormat As New StringFormat
             myStringFormat.FormatFlags = StringFormatFlags.DirectionVertical
             oG.DrawString(YLabel, FontUnit, oSolidBrush, 3, DrawHere, myStringFormat)
+            FontUnit.Dispose()
+            myStringFormat.Dispose()
 
             '標出邊界
             Xscale_Max = DataList.Count

@@ -351,10 +351,12 @@ Partial Public Class Thermo_ScatterAVGChart
             oSolidBrush.Color = PicColor
             oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, PictureMain.Height)
 
-            ' The margins are set anew at each draw, so the title band and the legend are added
-            ' to them once.
+            ' The margins and the hover maps are set anew at each draw, so the title band and the
+            ' legend are added once and the tooltips follow the points drawn last.
             UBoundary = 20
             DBoundary = 50
+            HPoint.Clear()
+            HPoint_AVG.Clear()
             If ShowTitle Then
                 oSolidBrush.Color = TitleBackColor
                 oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, TitleHeight)
@@ -368,6 +370,7 @@ Partial Public Class Thermo_ScatterAVGChart
                 Dim yTitle As Single = oG.MeasureString(Title, oTitleFont).Height
                 yTitle = (TitleHeight / 2) - (yTitle / 2)
                 oG.DrawString(Title, oTitleFont, oSolidBrush, xTitle, yTitle)
+                oTitleFont.Dispose()
             End If
 
             If ShowLegend Then
@@ -388,6 +391,7 @@ Partial Public Class Thermo_ScatterAVGChart
 
                 oSolidBrush.Color = Drawing.Color.Black
                 oG.DrawString(BGAVGLegend, oLegFont, oSolidBrush, LBoundary + 118, PictureMain.Height - legend_height - 4)
+                oLegFont.Dispose()
 
             End If
 
@@ -405,7 +409,7 @@ Partial Public Class Thermo_ScatterAVGChart
 
             'Draw X Label
             Dim xXUnit As Single = ((PictureMain.Width - (LBoundary + RBoundary)) / 2) + LBoundary
-            xXUnit = xXUnit - oG.MeasureString(XLabel, oFont).Width / 2
+            xXUnit = xXUnit - oG.MeasureString(XLabel, oLabelFont).Width / 2
             oSolidBrush.Color = UnitTitleColor
             If ShowLegend Then
                 ' With the legend shown, the X label goes 30 px below the X axis instead of near
@@ -420,15 +424,19 @@ Partial Public Class Thermo_ScatterAVGChart
             Select Case YLabel_horizontal
                 Case False
                     Dim xYUnit As Single = ((PictureMain.Height - (UBoundary + DBoundary)) / 2) + UBoundary
-                    xYUnit = xYUnit - oG.MeasureString(YLabel, oFont).Width / 2
+                    xYUnit = xYUnit - oG.MeasureString(YLabel, oLabelFont).Width / 2
                     Dim oStringFormat As New StringFormat
                     oStringFormat.FormatFlags = StringFormatFlags.DirectionVertical
                     oG.DrawString(YLabel, oLabelFont, oSolidBrush, 3, xYUnit, oStringFormat)
+                    oStringFormat.Dispose()
                 Case True
-                    Dim xYUnit As Single = ((-LBoundary) / 2) + Label1.Width / 2
+                    ' Centred over the left margin, as the other labels are over their space.
+                    Dim xYUnit As Single = (LBoundary / 2) - oG.MeasureString(YLabel, oLabelFont).Width / 2
                     Dim oStringFormat As New StringFormat
                     oG.DrawString(YLabel, oLabelFont, oSolidBrush, xYUnit, UBoundary - 20, oStringFormat)
+                    oStringFormat.Dispose()
             End Select
+            oLabelFont.Dispose()
 
             'Set scale
             Xscale_Max = DrawPoint.Count
