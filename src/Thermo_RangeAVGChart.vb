@@ -345,7 +345,7 @@ Public Class Thermo_RangeAVGChart
             ' whatever the data holds.
             MaxY = 600 / MaxyDivInteger
 
-        ElseIf Not IfFixMaxY Then
+        Else
             '取整數最大測試機台及最大測試片數
             Dim i1 As UInt16 = y
             ' Auto scale rounds the largest Max up on its leading digit: 347 gives "4" & "00" =

@@ -941,7 +941,7 @@ Partial Public Class Thermo_ScatterAVGChart
     Private Function MaxY(ByVal y As Single) As UShort
         If IfFixMaxY Then
             MaxY = YAixsMax
-        ElseIf IfFixMaxY = False Then
+        Else
             If y < 200 Then
                 MaxY = 200
                 YUnitLabel = 20
