@@ -347,11 +347,11 @@ Public Class Thermo_RangeAVGChart
 
         Else
             '取整數最大測試機台及最大測試片數
-            Dim i1 As UInt16 = y
+            Dim wholeMax As UInt16 = y
             ' Auto scale rounds the largest Max up on its leading digit: 347 gives "4" & "00" =
             ' 400, 9 gives 10, 950 gives 1000, and 0 gives 1.
-            Dim A1 As UInt16 = CInt(Mid(i1.ToString, 1, 1))
-            MaxY = CInt(A1 + 1 & StrDup(i1.ToString.Length - 1, "0"))
+            Dim leadDigit As UInt16 = CInt(Mid(wholeMax.ToString, 1, 1))
+            MaxY = CInt(leadDigit + 1 & StrDup(wholeMax.ToString.Length - 1, "0"))
         End If
     End Function
 
