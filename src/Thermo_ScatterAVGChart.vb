@@ -525,19 +525,16 @@ Partial Public Class Thermo_ScatterAVGChart
                     Dim iCountOPointList As UInt16
                     For iCountOPointList = 1 To DrawPoint(key).Count()
 
-                        Dim oPoint As New PointData
-                        oPoint = DrawPoint(key)(iCountOPointList - 1)
+                        Dim oPoint As PointData = DrawPoint(key)(iCountOPointList - 1)
                         Dim datamark As String
                         ' Negative readings are stored but never drawn or given a tooltip; zero is
                         ' drawn on the X axis.
                         If oPoint.MValue >= 0 Then
                             ' tool tip
-                            oPoint = DrawPoint(key)(iCountOPointList - 1)
                             datamark = oPoint.MDate & " " & oPoint.MValue.ToString
 
 
                             ' draw pic 
-                            oPoint = DrawPoint(key)(iCountOPointList - 1)
                             ' Readings above the axis maximum are pinned to the top edge while the
                             ' tooltip still shows the real value.
                             Select Case oPoint.MValue > Yscale_Max
@@ -567,8 +564,6 @@ Partial Public Class Thermo_ScatterAVGChart
                         PointSize = 2
                         Dim i As UInt16
                         For i = 1 To Draw_Avg_Line_Point1(key).Count()
-                            Dim curpoint As Single
-                            curpoint = LBoundary + (XPoint * i) + (XPoint / 2) - PointSize2
                             ' Only positive values are drawn and fed to the line, so zero and
                             ' negative values leave no vertex.
                             If Draw_Avg_Line_Point1(key)(i - 1).MValue > 0 Then 'if data>0 redraw
@@ -628,8 +623,6 @@ Partial Public Class Thermo_ScatterAVGChart
                         PointSize = 2
                         Dim i As UInt16
                         For i = 1 To Draw_Avg_Line_Point2(key).Count()
-                            Dim curpoint As Single
-                            curpoint = LBoundary + (XPoint * i) + (XPoint / 2) - PointSize2
                             If Draw_Avg_Line_Point2(key)(i - 1).MValue > 0 Then 'if data>0 redraw
 
                                 Select Case Draw_Avg_Line_Point2(key)(i - 1).MValue > Yscale_Max
@@ -679,8 +672,6 @@ Partial Public Class Thermo_ScatterAVGChart
                         PointSize = 2
                         Dim i As UInt16
                         For i = 1 To Draw_Avg_Line_Point2(key).Count()
-                            Dim curpoint As Single
-                            curpoint = LBoundary + (XPoint * i) + (XPoint / 2) - PointSize2
                             If Draw_Avg_Line_Point2(key)(i - 1).MValue > 0 Then 'if data>0 redraw
 
                                 Select Case Draw_Avg_Line_Point2(key)(i - 1).MValue > Yscale_Max
@@ -730,8 +721,6 @@ Partial Public Class Thermo_ScatterAVGChart
                         PointSize = 2
                         Dim i As UInt16
                         For i = 1 To Draw_Avg_Line_Point3(key).Count()
-                            Dim curpoint As Single
-                            curpoint = LBoundary + (XPoint * i) + (XPoint / 2) - PointSize2
                             If Draw_Avg_Line_Point3(key)(i - 1).MValue > 0 Then 'if data>0 redraw
 
                                 Select Case Draw_Avg_Line_Point3(key)(i - 1).MValue > Yscale_Max
@@ -782,8 +771,6 @@ Partial Public Class Thermo_ScatterAVGChart
                         PointSize = 2
                         Dim i As UInt16
                         For i = 1 To Draw_Avg_Line_Point4(key).Count()
-                            Dim curpoint As Single
-                            curpoint = LBoundary + (XPoint * i) + (XPoint / 2) - PointSize2
                             If Draw_Avg_Line_Point4(key)(i - 1).MValue > 0 Then 'if data>0 redraw
 
                                 Select Case Draw_Avg_Line_Point4(key)(i - 1).MValue > Yscale_Max
@@ -962,9 +949,8 @@ Partial Public Class Thermo_ScatterAVGChart
     ''' the YPoint from the latest DrawGraph.
     ''' </summary>
     Private Function YAxisPoint(ByVal y As Single) As Single
-        Dim h As Object = PictureMain.Height - (UBoundary + DBoundary)
-        Dim iResult As Single = UBoundary + (h - (y * YPoint))
-        Return iResult
+        Dim h As Single = PictureMain.Height - (UBoundary + DBoundary)
+        Return UBoundary + (h - (y * YPoint))
     End Function
 
     ''' <summary>
@@ -975,8 +961,7 @@ Partial Public Class Thermo_ScatterAVGChart
     Private Sub AddHashTable(ByVal x As Single, ByVal y As Single, ByVal str As String)
         For i As UInt16 = 0 To (PointSize * 2) - 1
             For j As UInt16 = 0 To (PointSize * 2) - 1
-                Dim opoint As New Point
-                opoint = New Point(x + i, y + j)
+                Dim opoint As New Point(x + i, y + j)
                 If Not HPoint.Contains(opoint) Then
                     HPoint.Add(opoint, str)
                 End If
@@ -990,8 +975,7 @@ Partial Public Class Thermo_ScatterAVGChart
     Private Sub AddAVGHashTable(ByVal x As Single, ByVal y As Single, ByVal str As String)
         For i As UInt16 = 0 To (PointSize2 * 2) - 1
             For j As UInt16 = 0 To (PointSize2 * 2) - 1
-                Dim opoint As New Point
-                opoint = New Point(x + i, y + j)
+                Dim opoint As New Point(x + i, y + j)
                 If Not HPoint_AVG.Contains(opoint) Then
                     HPoint_AVG.Add(opoint, str)
                 End If
