@@ -812,7 +812,6 @@ Partial Public Class Thermo_ScatterAVGChart
             If Me.Draw_normal_GLU_type = 1 Then
                 oPen.Width = 1
                 oPen.Color = Color.Red
-                oPen.Color = Color.Red
                 Dim i As Single
 
                 For i = 0 To AVGPoint.Count - 1
@@ -866,9 +865,7 @@ Partial Public Class Thermo_ScatterAVGChart
 
                     oSolidBrush.Color = Color.Red
                     oG.FillPolygon(oSolidBrush, getPointArry(curpoint, YAxisPoint(MaxGluPoint(i)), 0))
-                    oSolidBrush.Color = Color.Red
                     oG.FillPolygon(oSolidBrush, getPointArry_right(curpoint, YAxisPoint(MaxGluPoint(i)), 0))
-                    oSolidBrush.Color = Color.Red
                     oG.FillPolygon(oSolidBrush, getPointArry_left(curpoint, YAxisPoint(MaxGluPoint(i)), 0))
                     oPen.Color = Color.Red
                     oPen.Width = 2
@@ -881,9 +878,7 @@ Partial Public Class Thermo_ScatterAVGChart
                     PointSize = 0
                     oSolidBrush.Color = Color.Green
                     oG.FillPolygon(oSolidBrush, getPointArry(curpoint, YAxisPoint(minGluPoint(i)), 0))
-                    oSolidBrush.Color = Color.Green
                     oG.FillPolygon(oSolidBrush, getPointArry_right(curpoint, YAxisPoint(minGluPoint(i)), 0))
-                    oSolidBrush.Color = Color.Green
                     oG.FillPolygon(oSolidBrush, getPointArry_left(curpoint, YAxisPoint(minGluPoint(i)), 0))
                     oPen.Color = Color.Green
                     oG.DrawLine(oPen, curpoint, YAxisPoint(AVGPoint(i)) - PointSize + 3, curpoint, YAxisPoint(minGluPoint(i)))
