@@ -123,7 +123,7 @@ Partial Public Class Thermo_ScatterAVGChart
     Public YLabel_horizontal As Boolean = False
 #Region "initialize"
 
-    Private Sub UserControl1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub BG_ScatterAVGChart_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     End Sub
 
@@ -188,7 +188,7 @@ Partial Public Class Thermo_ScatterAVGChart
     ''' Shows the bitmap once initializeGraphSheet has created it, otherwise a placeholder label
     ''' over the whole control.
     ''' </summary>
-    Private Sub CharBox_XY_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub BG_ScatterAVGChart_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         If Not IsNothing(oGraph) Then
             lblDesc.Visible = False
             PictureMain.Image = oGraph
