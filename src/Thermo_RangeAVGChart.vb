@@ -310,9 +310,9 @@ Public Class Thermo_RangeAVGChart
     ''' value 300 gives 20 + 230 - 115 = 135.
     ''' </summary>
     Private Function YAxisPoint(ByVal y As Single) As Single
-        Dim x As Single
-        x = PictureMain.Height - (UBoundary + DBoundary)
-        YAxisPoint = UBoundary + (x - (y * YPoint))
+        Dim h As Single
+        h = PictureMain.Height - (UBoundary + DBoundary)
+        YAxisPoint = UBoundary + (h - (y * YPoint))
     End Function
 
     Private Sub BG_RangeAVGChart_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
